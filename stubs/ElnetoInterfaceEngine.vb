@@ -49,7 +49,7 @@ Namespace ElnetoInterfaceEngine
 			End Get
 		End Property
 
-		' Starts the addIn and lists it, then opens Outlook's windows to it.
+		' Starts the module and lists it, then opens Outlook's windows to it.
 		Public Sub Load(ByVal addIn As IModuleAPI)
 			addIn.YSStartup(Me)
 			Console.WriteLine("Module " & addIn.Key & ": " & addIn.RegistryName & ", """ & addIn.FriendlyName & """, version " & addIn.Version & ", user """ & addIn.User & """")
@@ -65,7 +65,7 @@ Namespace ElnetoInterfaceEngine
 			Console.WriteLine(addIn.RegistryName & "." & functionName & ": " & msg)
 		End Sub
 
-		' Outlook's ItemSend: True when the item went, False when a addIn held it back.
+		' Outlook's ItemSend: True when the item went, False when a module held it back.
 		Public Function Send(ByVal item As Object) As Boolean
 			Dim cancel As Boolean
 			For Each addIn As IModuleAPI In m_sendSubscribers
