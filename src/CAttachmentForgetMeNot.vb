@@ -342,7 +342,7 @@ Partial Public Class CAttachmentForgetMeNot
 											loc = YSUtil_Compare(stackWith, lookFor)
 										End If
 										If loc Then
-											keywordCount = keywordCount - loc
+											keywordCount = keywordCount - 1
 										End If
 									Next
 

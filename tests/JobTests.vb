@@ -103,11 +103,12 @@ Public Class JobTests
 	End Sub
 
 	<Fact>
-	Public Sub SendCheck_ExceptionPhraseOrWildcardLetsItGo()
+	Public Sub SendCheck_ExceptionPhraseOrWildcardTakesBackOneKeyword()
 		Load("ExceptionsList", "no attachment;see * at noon")
 		Assert.True(Send(NewMail("Lunch", "No attachment needed.")))
 		Assert.True(Send(NewMail("Lunch", "The attached menu: see you at noon.")))
-		Assert.Equal("", m_dialogs)
+		Assert.False(Send(NewMail("Report", "Please find the report attached. The lunch menu needs no attachment.")))
+		Assert.Equal("frmYesNo ", m_dialogs)
 	End Sub
 
 	<Fact>
