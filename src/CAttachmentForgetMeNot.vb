@@ -303,17 +303,17 @@ Partial Public Class CAttachmentForgetMeNot
 								' Check if the definitive attachment mentioned the message at all.
 								Dim attKeywords As New ElnetoShared.CKeywords
 								attKeywords.KeywordList = thePref
-								Dim stackWith As String = LCase(rOlMail.Subject) & " " & LCase(rOlMail.Body)
+								Dim messageText As String = LCase(rOlMail.Subject) & " " & LCase(rOlMail.Body)
 								Dim loc As Integer
 								' Strip out everything below original message
-								loc = InStr(1, stackWith, "-----original message")
+								loc = InStr(1, messageText, "-----original message")
 								If loc Then
-									stackWith = Left(stackWith, loc)
+									messageText = Left(messageText, loc)
 								Else
 									' Strip out everything below forwarded message
-									loc = InStr(1, stackWith, "from:")
+									loc = InStr(1, messageText, "from:")
 									If loc Then
-										stackWith = Left(stackWith, loc - 1)
+										messageText = Left(messageText, loc - 1)
 									End If
 								End If
 
@@ -322,7 +322,7 @@ Partial Public Class CAttachmentForgetMeNot
 								Dim i As Integer
 								For i = 0 To attKeywords.PhraseCount - 1
 									lookFor = attKeywords.PhraseItem(i)
-									loc = FindRegularExpressionMatch(stackWith, lookFor)
+									loc = FindRegularExpressionMatch(messageText, lookFor)
 									If loc Then
 										keywordCount = keywordCount + loc
 									End If
@@ -337,9 +337,9 @@ Partial Public Class CAttachmentForgetMeNot
 									attExceptions.KeywordList = thePref1
 									For i = 0 To attExceptions.PhraseCount - 1
 										lookFor = attExceptions.PhraseItem(i)
-										loc = InStr(1, stackWith, lookFor, vbTextCompare)
+										loc = InStr(1, messageText, lookFor, vbTextCompare)
 										If loc = 0 Then
-											loc = YSUtil_Compare(stackWith, lookFor)
+											loc = YSUtil_Compare(messageText, lookFor)
 										End If
 										If loc Then
 											keywordCount = keywordCount - 1
