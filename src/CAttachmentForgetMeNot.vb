@@ -262,7 +262,7 @@ Partial Public Class CAttachmentForgetMeNot
 					' Time to do some work...
 					On Error GoTo [catch]
 
-					Dim glbRealAttachments As ElnetoShared.CRealAttachments
+					Dim realAttachments As ElnetoShared.CRealAttachments
 
 					' Before looking for keywords, check if the user wants to always be warned.
 					Dim alwaysPrompt As Integer = GetSetting(YSUtil_GetAppTitle, m_section, m_prefAlwaysPrompt, "0")
@@ -285,12 +285,12 @@ Partial Public Class CAttachmentForgetMeNot
 						' No - user wants to be warned only when keyword and real attachments are found.
 						Dim normalAttachmentCount As Integer = GetSetting(YSUtil_GetAppTitle, m_section, m_prefNormalAttachmentCount, 0)
 
-						' See if CReal_Attachments thinks this is a real attachment.
-						glbRealAttachments = New ElnetoShared.CRealAttachments
+						' See if CRealAttachments thinks this is a real attachment.
+						realAttachments = New ElnetoShared.CRealAttachments
 						olApplication = m_engine.olApp
-						glbRealAttachments.olApp = olApplication
-						glbRealAttachments.Section = m_section
-						Dim actualAttachmentCount As Integer = glbRealAttachments.Count(item)
+						realAttachments.olApp = olApplication
+						realAttachments.Section = m_section
+						Dim actualAttachmentCount As Integer = realAttachments.Count(item)
 						If actualAttachmentCount <= normalAttachmentCount Then
 							' Since attachments have been accounted for we don't have to check whether the message
 							' contains any.  We only need to determine whether or not any irrelevant inline attachments
@@ -373,7 +373,7 @@ Partial Public Class CAttachmentForgetMeNot
 
 					End If
 					rOlMail = Nothing
-					glbRealAttachments = Nothing
+					realAttachments = Nothing
 					olApplication = Nothing
 				End If
 		End Select
