@@ -300,7 +300,7 @@ Partial Public Class CAttachmentForgetMeNot
 							Dim thePref As String = GetSetting(YSUtil_GetAppTitle, m_section, m_prefKeywords, "Not Found")
 							If thePref <> "Not Found" Then
 
-								' Check if the definitive attachment mentioned the message at all.
+								' Check if the message mentions an attachment at all.
 								Dim attKeywords As New ElnetoShared.CKeywords
 								attKeywords.KeywordList = thePref
 								Dim messageText As String = LCase(rOlMail.Subject) & " " & LCase(rOlMail.Body)
